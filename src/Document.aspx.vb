@@ -16,7 +16,7 @@ Public Class Document
     Protected WithEvents cmbOrders As System.Web.UI.WebControls.DropDownList
     Protected WithEvents btnRunReport As System.Web.UI.WebControls.Button
 
-    Private Const DB_CONNECTION As String = "Data source=dbserver.example;initial catalog=Northwind; User id=ReportUser; Password=<password>;"
+    Private Shared ReadOnly DB_CONNECTION As String = ConfigurationManager.ConnectionStrings("Northwind").ConnectionString
 
 
 #Region " Web Form Designer Generated Code "
