@@ -40,8 +40,9 @@ Module Server
                 Do
                     Dim h = r.ReadBytes(8)
                     If h.Length < 8 Then Throw New EndOfStreamException
+                    Dim length = h(2) * 256 + h(3) - 8
                     type = h(0)
-                    msg.Write(r.ReadBytes(h(2) * 256 + h(3) - 8), 0, h(2) * 256 + h(3) - 8)
+                    msg.Write(r.ReadBytes(length), 0, length)
                     If (h(1) And 1) = 1 Then Exit Do
                 Loop
                 Dim reply As New MemoryStream, w As New BinaryWriter(reply, Encoding.Unicode)
