@@ -64,6 +64,11 @@ Public Class Document
         End If
     End Sub
 
+    Private Sub Page_Unload(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Unload
+        invoiceDoc1.Close()
+        invoiceDoc1.Dispose()
+    End Sub
+
     Private Sub btnRunReport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRunReport.Click
         Dim daInvoice As New SqlDataAdapter("GetInvoiceForCustomer_sp", DB_CONNECTION)
         Dim dsInvoice As New InvoiceDS
@@ -90,6 +95,7 @@ Public Class Document
         ' stream gives bytBuffer(2047).
         Dim bytBuffer(CInt(strmReportStream.Length) - 1) As Byte
         strmReportStream.Read(bytBuffer, 0, CInt(strmReportStream.Length))
+        strmReportStream.Close()
         Response.BinaryWrite(bytBuffer)
 
         ' Ends the response here so no page markup follows the PDF bytes.

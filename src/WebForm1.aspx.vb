@@ -49,5 +49,9 @@ Partial Public Class WebForm1
 
     End Sub
 
+    Private Sub Page_Unload(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Unload
+        masterDetail1.Close()
+        masterDetail1.Dispose()
+    End Sub
 
 End Class

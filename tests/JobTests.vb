@@ -58,6 +58,19 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub PagesDisposeTheirReportsWhenTheyUnload()
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each page As Object In {New Document, New WebForm1}
+            page.GetType().GetMethod("OnInit", flags).Invoke(page, {EventArgs.Empty})
+            Dim report As ComponentModel.Component = page.GetType().GetProperty(If(TypeOf page Is Document, "invoiceDoc1", "masterDetail1"), flags).GetValue(page)
+            Dim disposed = False
+            AddHandler report.Disposed, Sub() disposed = True
+            page.GetType().GetMethod("OnUnload", flags).Invoke(page, {EventArgs.Empty})
+            Assert.True(disposed)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub CreateReportGivesANewInvoiceDocWithTheComponentsSite()
         Dim cached As New CachedInvoiceDoc
         Call New ComponentModel.Container().Add(cached)

@@ -71,6 +71,11 @@ Namespace CrystalDecisions.CrystalReports.Engine
             Data = ds
         End Sub
 
+        ''' <summary>Lets go of the report's data.</summary>
+        Public Sub Close()
+            Data = Nothing
+        End Sub
+
         Public Sub SetDatabaseLogon(user As String, password As String)
             Logon = ";User Id=" & user & ";Password=" & password
         End Sub
