@@ -4,10 +4,10 @@ Imports CRWebSamples
 Imports Xunit
 
 ''' <summary>
-''' A test a job: the pages over HTTP as ./start serves them, with Northwind.sql's data, and the
-''' report classes in process.
+''' The pages over HTTP as ./start serves them, with Northwind.sql's data, and the report
+''' classes in process.
 ''' </summary>
-Public Class JobTests
+Public Class CRWebSamplesTests
     Private Const Address As String = "http://127.0.0.1:8080/"
     Private ReadOnly Client As New HttpClient
 
